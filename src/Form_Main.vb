@@ -17,7 +17,7 @@ Public Class Form_Main
     Dim MaxNumber As Integer = 500
     Dim X(0) As Double
     Dim Y(0) As Integer
-    Dim Timer As Integer
+    Dim Timer As Long
     Dim Data_Offset As Double = 0.003567
     Dim Value_ave As Double = 0
     'sw   - 用于写入 Stream
@@ -56,9 +56,10 @@ Public Class Form_Main
         End If
         FlgCheck = True
         Data_Thread.Start()
+        ReadDI.Start()
     End Sub
     Public Sub Data()
-        While 1
+        While FlgCheck
             NumberValues = 0
             NumberValuesShow = 0
             ReDim Values(100)
@@ -67,9 +68,9 @@ Public Class Form_Main
             MaxShow = -5
             AiCtrl.Prepare()
             AiCtrl.Start()
-            Timer = Now.Second * 1000 + Now.Millisecond
+            Timer = Now.Ticks \ 10000
             Sleep(100)
-            Timer = Now.Second * 1000 + Now.Millisecond - Timer
+            Timer = Now.Ticks \ 10000 - Timer
             AiCtrl.Stop()
         End While
     End Sub
@@ -103,7 +104,7 @@ Public Class Form_Main
                     DoCtrl.Write(0, 2)
                     AiCtrl.Prepare()
 
-                    Timer = Now.Second * 1000 + Now.Millisecond
+                    Timer = Now.Ticks \ 10000
 
                     AiCtrl.Start()
 
@@ -116,7 +117,7 @@ Public Class Form_Main
                     DiCtrl.Read(0, portData1)
                     ' Set the run length and the peak before Stop, because the Stopped handler
                     ' reads Timer and MaxShow1.
-                    Timer = Now.Second * 1000 + Now.Millisecond - Timer
+                    Timer = Now.Ticks \ 10000 - Timer
                     MaxShow1 = MaxShow
                     AiCtrl.Stop()
 
@@ -185,10 +186,9 @@ Public Class Form_Main
     Private Delegate Sub ShowValue(ByVal sender As Object, ByVal e As Automation.BDaq.BfdAiEventArgs)
 
     Private Sub AiCtrl_Stopped(ByVal sender As Object, ByVal e As BfdAiEventArgs) Handles AiCtrl.Stopped
-        ' Timer is the run length in ms, and runs under 100 ms leave the display unchanged. It
-        ' counts only milliseconds within the current minute, so a run crossing a minute boundary
-        ' comes out negative and is skipped too.
-        If Timer < 100 Then Exit Sub
+        ' Timer is the run length in ms, and runs under 100 ms leave the display unchanged, as
+        ' does a run that ends after the form has closed.
+        If Timer < 100 Or Not FlgCheck Then Exit Sub
         ' The Stopped event can arrive off the UI thread, so the handler re-enters through Invoke
         ' before touching X, Y and the label.
         If Me.InvokeRequired Then
@@ -199,7 +199,7 @@ Public Class Form_Main
         '统计重复数字
         Dim i, j As Integer
         Dim flg As Boolean = 0
-        ' Index 0 of X and Y never holds a result, and the sort below uses X(0) as swap space.
+        ' Index 0 of X and Y never holds a result, and the sort below uses X(0) and Y(0) as swap space.
         For i = 1 To X.Length - 1
             If X(i) = MaxShow1 Then
                 flg = True
@@ -220,6 +220,9 @@ Public Class Form_Main
                     X(0) = X(i)
                     X(i) = X(j)
                     X(j) = X(0)
+                    Y(0) = Y(i)
+                    Y(i) = Y(j)
+                    Y(j) = Y(0)
                 End If
             Next
         Next
