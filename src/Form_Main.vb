@@ -79,11 +79,10 @@ Public Class Form_Main
             '读取电磁炉上传的数据
             Dim ec As ErrorCode
             Dim value As Byte = 0
-            ec = 0
             ec = DiCtrl.Read(0, value)
 
             ' Any nonzero error code ends polling for good.
-            If ec <> 0 Then
+            If ec <> ErrorCode.Success Then
                 Exit Sub
             End If
             '检测上升沿
