@@ -112,7 +112,7 @@ Public Class Form_Main
                 '检测下降沿  
                 If FlgRun Then
                     portData1 = 0
-                    FlgRun = 0
+                    FlgRun = False
                     DiCtrl.Read(0, portData1)
                     ' Set the run length and the peak before Stop, because the Stopped handler
                     ' reads Timer and MaxShow1.
@@ -197,7 +197,7 @@ Public Class Form_Main
         End If
         '统计重复数字
         Dim i, j As Integer
-        Dim flg As Boolean = 0
+        Dim flg As Boolean = False
         ' Index 0 of X and Y never holds a result, and the sort below uses X(0) and Y(0) as swap space.
         For i = 1 To X.Length - 1
             If X(i) = MaxShow1 Then
@@ -206,7 +206,7 @@ Public Class Form_Main
                 Exit For
             End If
         Next
-        If flg = 0 Then
+        If Not flg Then
             ReDim Preserve X(X.Length)
             ReDim Preserve Y(Y.Length)
             X(X.Length - 1) = Math.Round(MaxShow1, 3)
