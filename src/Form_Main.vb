@@ -68,9 +68,9 @@ Public Class Form_Main
             MaxShow = -5
             AiCtrl.Prepare()
             AiCtrl.Start()
-            Timer = Now.Ticks \ 10000
+            Timer = Now.Ticks \ TimeSpan.TicksPerMillisecond
             Sleep(100)
-            Timer = Now.Ticks \ 10000 - Timer
+            Timer = Now.Ticks \ TimeSpan.TicksPerMillisecond - Timer
             AiCtrl.Stop()
         End While
     End Sub
@@ -103,7 +103,7 @@ Public Class Form_Main
                     DoCtrl.Write(0, 2)
                     AiCtrl.Prepare()
 
-                    Timer = Now.Ticks \ 10000
+                    Timer = Now.Ticks \ TimeSpan.TicksPerMillisecond
 
                     AiCtrl.Start()
 
@@ -116,7 +116,7 @@ Public Class Form_Main
                     DiCtrl.Read(0, portData1)
                     ' Set the run length and the peak before Stop, because the Stopped handler
                     ' reads Timer and MaxShow1.
-                    Timer = Now.Ticks \ 10000 - Timer
+                    Timer = Now.Ticks \ TimeSpan.TicksPerMillisecond - Timer
                     MaxShow1 = MaxShow
                     AiCtrl.Stop()
 
