@@ -130,8 +130,6 @@ Public Class Form_Main
         Dim i As Integer
         Dim Value As Double = 0
         Dim ValueShow As Double = 0
-        Dim Value_ave1 As Double = 0
-        Dim Data_Offset1 As Byte = 0
 
         AiCtrl.GetData(e.Count, Temp)
 
@@ -170,7 +168,6 @@ Public Class Form_Main
         If MinShow > ValueShow Then
             MinShow = ValueShow
         End If
-        Value_ave1 = ValueShow
         If NumberValuesShow < ValueShows.Length - 1 Then
             If MaxShow < ValueShow Then
                 MaxShow = ValueShow
